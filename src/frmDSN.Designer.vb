@@ -117,7 +117,7 @@ Partial Class frmDSN
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.Color.Honeydew
-        Me.ClientSize = New System.Drawing.Size(340, 185)
+        Me.ClientSize = New System.Drawing.Size(340, 215)
         Me.ControlBox = False
         Me.Controls.Add(Me.cmdClose)
         Me.Controls.Add(Me.cmdConnect)
