@@ -17,7 +17,12 @@ Public Class LoginForm
         adapter.SelectCommand.CommandType = CommandType.Text
         adapter.SelectCommand.Parameters.AddWithValue("@DatabaseName", strDatabaseName)
         Dim ds As Object = New DataSet
-        adapter.Fill(ds)
+        Try
+            adapter.Fill(ds)
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "LOGIN FAILED")
+            Exit Sub
+        End Try
         Dim dt As DataTable = ds.Tables(0)
         Dim iRowCount As Integer = dt.Rows.Count
         If iRowCount <= 0 Then

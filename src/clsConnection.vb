@@ -13,6 +13,7 @@ Public Class clsConnection
         Dim cn As OdbcConnection
         cn = New OdbcConnection(strMasterConnectionString)
         cn.Open()
+        cn.Close()
 
         OpenDBConnection = True
 

@@ -44,7 +44,7 @@ Public Class clsGeneralFunction
     Public Function GridTranslateNumber(ByVal strValue As String) As String
         ' Two decimals, no leading zero and no digit grouping, e.g. "0.5" gives ".50" and "1234.5"
         ' gives "1234.50".
-        GridTranslateNumber = FormatNumber(strValue, 2, TriState.UseDefault, TriState.False, TriState.False)
+        GridTranslateNumber = FormatNumber(strValue, 2, TriState.False, TriState.False, TriState.False)
     End Function
 
     ''' <summary>
@@ -70,7 +70,7 @@ Public Class clsGeneralFunction
         For iPosition = 1 To Len(InString)
             If bToUpper Then
                 sResult = sResult & UCase(Mid(InString, iPosition, 1))
-                bToUpper = False
+                bToUpper = (Mid(InString, iPosition, 1) = " " Or Mid(InString, iPosition, 1) = vbLf)
             Else
                 sResult = sResult & LCase(Mid(InString, iPosition, 1))
 

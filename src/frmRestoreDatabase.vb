@@ -95,9 +95,9 @@ L0:
     ''' failure.
     ''' </summary>
     Public Sub createdb(ByVal strDBName As String)
+        Dim connC As New SqlConnection(strMasterConnectionString)
         Try
             Dim clsObj As New clsConnection
-            Dim connC As New SqlConnection(strMasterConnectionString)
             connC.Open()
             Dim strSQL As String = "CREATE DATABASE [" & Replace(strDBName, "]", "]]") & "]"
             Dim comm As SqlCommand = New SqlCommand(strSQL, connC)
@@ -106,6 +106,7 @@ L0:
             reader.Close()
             connC.Close()
         Catch ex As Exception
+            connC.Close()
         End Try
     End Sub
 
@@ -114,9 +115,9 @@ L0:
     ''' copies without checking which ones exist.
     ''' </summary>
     Public Sub deletedb(ByVal strDBName As String)
+        Dim connC As New SqlConnection(strMasterConnectionString)
         Try
             Dim clsObj As New clsConnection
-            Dim connC As New SqlConnection(strMasterConnectionString)
             connC.Open()
             Dim strSQL As String = "DROP DATABASE [" & Replace(strDBName, "]", "]]") & "]"
             Dim comm As SqlCommand = New SqlCommand(strSQL, connC)
@@ -125,6 +126,7 @@ L0:
             reader.Close()
             connC.Close()
         Catch ex As Exception
+            connC.Close()
         End Try
     End Sub
 
@@ -182,8 +184,8 @@ L0:
     ''' <summary>
     ''' Setup restore: ends sessions on strDBName, restores the backup as strDBName, then restores
     ''' it again as strDBName_Archive next to the first copy's files, and finally renames the
-    ''' archive's logical files. On most errors the outer Catch only closes the connection, with no
-    ''' message.
+    ''' archive's logical files. On most errors the outer Catch shows the error and closes the
+    ''' connection.
     ''' </summary>
     Private Sub BlankdbRestore(ByVal strDBName As String)
         Dim clsObj As New clsConnection
@@ -254,6 +256,7 @@ L0:
                 cmdSelectPath.Enabled = True
                 cmdClose.Enabled = True
                 cmdBackupDB.Enabled = True
+                connC.Close()
                 Exit Sub
             End Try
             dtvaluetable = dsvalue.Tables(0)
@@ -286,6 +289,7 @@ L0:
                     cmdSelectPath.Enabled = True
                     cmdClose.Enabled = True
                     cmdBackupDB.Enabled = True
+                    connC.Close()
                     Exit Sub
                 End If
                 ds.Dispose()
@@ -316,6 +320,7 @@ L0:
             Call ChangeLogicalFileName(strDBName & "_Archive", strDBName & "_log", strDBName & "_Archive_log")
             MsgBox("DATABASE HAS BEEN SUCCESSFULLY RESTORED.")
         Catch ex As Exception
+            MsgBox(ex.Message.ToString, MsgBoxStyle.Information)
             connC.Close()
         End Try
     End Sub
@@ -324,9 +329,9 @@ L0:
     ''' Renames one logical file of strDBName. All errors are swallowed.
     ''' </summary>
     Public Sub ChangeLogicalFileName(ByVal strDBName As String, ByVal strOldName As String, ByVal strNewName As String)
+        Dim connC As New SqlConnection(strMasterConnectionString)
         Try
             Dim clsObj As New clsConnection
-            Dim connC As New SqlConnection(strMasterConnectionString)
             connC.Open()
             Dim strsql As String = "ALTER DATABASE " & "[" & Replace(strDBName, "]", "]]") & "]" & " MODIFY FILE (NAME=N'" & Replace(strOldName, "'", "''") & "', NEWNAME=N'" & Replace(strNewName, "'", "''") & "')"
             Dim Ctrm As SqlCommand = New SqlCommand(strsql, connC)
@@ -335,6 +340,7 @@ L0:
             drRs.Close()
             connC.Close()
         Catch ex As Exception
+            connC.Close()
         End Try
     End Sub
 
@@ -408,6 +414,7 @@ L0:
                 cmdSelectPath.Enabled = True
                 cmdClose.Enabled = True
                 cmdBackupDB.Enabled = True
+                connC.Close()
                 Exit Sub
             End Try
             dtvaluetable = dsvalue.Tables(0)
@@ -430,6 +437,7 @@ L0:
                         cmdSelectPath.Enabled = True
                         cmdClose.Enabled = True
                         cmdBackupDB.Enabled = True
+                        connC.Close()
                         Exit Sub
                     End If
                 Else
@@ -447,6 +455,7 @@ L0:
                         cmdSelectPath.Enabled = True
                         cmdClose.Enabled = True
                         cmdBackupDB.Enabled = True
+                        connC.Close()
                         Exit Sub
                     End If
                 End If

@@ -88,7 +88,7 @@ Err_Handler:
         Dim iLoopVar As Object
         Dim strDecrypted As Object = ""
         For iLoopVar = 1 To Len(strEncrypted)
-            strDecrypted = strDecrypted & Chr(Asc(Mid$(strEnCryptionKey, iLoopVar, 1)) Xor Asc(Mid(strEncrypted, iLoopVar, 1)))
+            strDecrypted = strDecrypted & Chr(Asc(Mid$(strEnCryptionKey, ((iLoopVar - 1) Mod Len(strEnCryptionKey)) + 1, 1)) Xor Asc(Mid(strEncrypted, iLoopVar, 1)))
         Next
         Return strDecrypted
 
@@ -101,7 +101,7 @@ Err_Handler:
         Dim KeyUpperBound As Object = 96
 
         For iLoopVar = 1 To iKeyLength
-            GenKeyStr = GenKeyStr & Chr(Int((((KeyUpperBound - KeyLowerBound) + 1) * 3) + KeyLowerBound)) & ""
+            GenKeyStr = GenKeyStr & Chr(Int((((KeyUpperBound - KeyLowerBound) + 1) * Rnd()) + KeyLowerBound)) & ""
         Next
 
         Return GenKeyStr
@@ -121,7 +121,7 @@ Err_Handler:
             Dim encoding As System.Text.Encoding = System.Text.Encoding.UTF8
             Return (encoding.GetString(ms.ToArray()))
         Catch e As Exception
-            Return e.Message
+            Return Nothing
         End Try
 
     End Function

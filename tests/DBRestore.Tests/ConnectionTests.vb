@@ -137,6 +137,27 @@ Public Class ConnectionTests
     End Sub
 
     <Fact>
+    Public Sub Login_ServerRefusesMasterConnection_SaysWhyAndStays()
+        RunOnUi(Sub()
+                    WriteServerIni("RefusedShop", "wrong")
+                    Assert.False(ConnectDatbase(0))
+                    Dim login As New LoginForm
+                    login.Show()
+                    Assert.Contains("Login failed", Said.Single())
+                    Assert.True(login.Visible And Not login.IsDisposed)
+                End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub Ciphers_KeySpansItsRange_LongTextRoundTrips_BadTextDecryptsToNothing()
+        Assert.True(strEnCryptionKey.Distinct().Count() > 1 And strEnCryptionKey.All(Function(c) c >= "#"c And c <= "`"c))
+        Dim text As String = "a text longer than the twenty-five character key"
+        Assert.Equal(text, CStr(DeCryption(DeCryption(text))))
+        Assert.Null(Decrypt("not base64!"))
+        Assert.Equal("b0ss", Decrypt(Encrypt("b0ss")))
+    End Sub
+
+    <Fact>
     Public Sub Login_Admin_OpensRestoreInEDBMode()
         RunOnUi(Sub()
                     CreateDatabaseWithUsers("AdminShop", "boss", "b0ss", 1001)

@@ -90,6 +90,19 @@ Public Class RestoreTests
     End Sub
 
     <Fact>
+    Public Sub BlankRestore_ArchiveInUse_SaysWhy()
+        RunOnUi(Sub()
+                    CreateDatabaseWithUsers("BusySource")
+                    Dim backup As String = MakeBackup("BusySource", "BusyShop")
+                    Dim restore As frmRestoreDatabase = OpenBlankRestore("BusyShop")
+                    Using other As New Data.SqlClient.SqlConnection("Data Source=" & StandIn.Server & ";Initial Catalog=BusyShop_Archive;User ID=sa;password=" & StandIn.Password & ";Pooling=False")
+                        other.Open()
+                        Assert.Contains("in use", RestoreFrom(restore, backup))
+                    End Using
+                End Sub)
+    End Sub
+
+    <Fact>
     Public Sub BlankRestore_FileThatIsNoBackup_DropsBoth()
         RunOnUi(Sub()
                     Dim notBackup As String = Path.Combine(StandIn.DataFolder, "notes.bak")
