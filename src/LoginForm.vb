@@ -1,6 +1,5 @@
 Imports System.Data.SqlClient
 Public Class LoginForm
-    Dim ObjFunction As New clsGeneralFunction
 
     Private Sub LoginForm_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         '//Load a form
@@ -9,7 +8,6 @@ Public Class LoginForm
         Catch ex As Exception
             'error occured
         End Try
-        Dim objConn As New clsConnection
         Dim cnSenderDatabase As SqlConnection
         cnSenderDatabase = New SqlConnection(strMasterConnectionString)
         Dim strSQLQuery As String = "SELECT name FROM sys.databases WHERE name = @DatabaseName"
@@ -43,7 +41,6 @@ Public Class LoginForm
         If ValidateMe() = False Then
             Exit Function
         End If
-        Dim objConn As New clsConnection 'connection open
 
         cnReccontSetupDatabase = New SqlConnection(strDBConnectionString)
         strSQLQuery = "SELECT UserId,UserName,LoginName,UserPassword,UserGroupId" & _

@@ -54,7 +54,6 @@ Public Class clsGeneralFunction
     Public Function TitleCase(ByVal InString As String) As String
         'make each word Initcap
         Dim iPosition As Short
-        Dim iLen As Short
         Dim sResult As String
         Dim bToUpper As Boolean
 

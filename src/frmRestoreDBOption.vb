@@ -4,7 +4,6 @@ Public Class frmRestoreDBOption
 
     Private Sub btnRestoreBlankDatabase_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRestoreBlankDatabase.Click
 
-        Dim cn As New clsConnection
         Dim cnn As New SqlConnection(strMasterConnectionString)
         Dim sql_str As String
         Dim dat As SqlDataAdapter
@@ -42,7 +41,6 @@ Public Class frmRestoreDBOption
     End Sub
 
     Private Sub btnRestoreExistingDatabase_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRestoreExistingDatabase.Click
-        Dim cn As New clsConnection
         Dim cnn As New SqlConnection(strMasterConnectionString)
         Dim sql_str As String
         Dim dat As SqlDataAdapter

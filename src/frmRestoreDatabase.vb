@@ -97,7 +97,6 @@ L0:
     Public Sub createdb(ByVal strDBName As String)
         Dim connC As New SqlConnection(strMasterConnectionString)
         Try
-            Dim clsObj As New clsConnection
             connC.Open()
             Dim strSQL As String = "CREATE DATABASE [" & Replace(strDBName, "]", "]]") & "]"
             Dim comm As SqlCommand = New SqlCommand(strSQL, connC)
@@ -117,7 +116,6 @@ L0:
     Public Sub deletedb(ByVal strDBName As String)
         Dim connC As New SqlConnection(strMasterConnectionString)
         Try
-            Dim clsObj As New clsConnection
             connC.Open()
             Dim strSQL As String = "DROP DATABASE [" & Replace(strDBName, "]", "]]") & "]"
             Dim comm As SqlCommand = New SqlCommand(strSQL, connC)
@@ -188,12 +186,10 @@ L0:
     ''' connection.
     ''' </summary>
     Private Sub BlankdbRestore(ByVal strDBName As String)
-        Dim clsObj As New clsConnection
         Dim connC As SqlConnection
         Dim lngSPID As Integer
         Dim lngTotalRows As Integer
         Dim dtWho As DataTable
-        Dim connDB As SqlConnection
         Dim dtvaluetable As DataTable
         Dim ctrmdelete As SqlCommand
         Dim dtafileRows As Integer
@@ -202,7 +198,6 @@ L0:
         Dim strRestoreActive As String = ""
         Dim strRestoreArchive As String = ""
         connC = New SqlConnection(strMasterConnectionString)
-        connDB = New SqlConnection(strDBConnectionString)
 
         Try
             connC.Open()
@@ -331,7 +326,6 @@ L0:
     Public Sub ChangeLogicalFileName(ByVal strDBName As String, ByVal strOldName As String, ByVal strNewName As String)
         Dim connC As New SqlConnection(strMasterConnectionString)
         Try
-            Dim clsObj As New clsConnection
             connC.Open()
             Dim strsql As String = "ALTER DATABASE " & "[" & Replace(strDBName, "]", "]]") & "]" & " MODIFY FILE (NAME=N'" & Replace(strOldName, "'", "''") & "', NEWNAME=N'" & Replace(strNewName, "'", "''") & "')"
             Dim Ctrm As SqlCommand = New SqlCommand(strsql, connC)
@@ -349,14 +343,11 @@ L0:
     ''' the same path ending in .ldf for the log.
     ''' </summary>
     Private Sub dbRestore(ByVal strDBName As String)
-        Dim clsObj As New clsConnection
         Dim connC As SqlConnection
 
         Dim lngSPID As Integer
         Dim lngTotalRows As Integer
         Dim dtWho As DataTable
-
-        Dim connDB As SqlConnection
 
         Dim dtvaluetable As DataTable
         Dim dtafileRows As Integer
@@ -367,7 +358,6 @@ L0:
         Dim strRestore As String = ""
 
         connC = New SqlConnection(strMasterConnectionString)
-        connDB = New SqlConnection(strDBConnectionString)
 
         Try
 
