@@ -14,7 +14,7 @@ Public Class LoginForm
         Dim adapter As New SqlDataAdapter(strSQLQuery, cnSenderDatabase)
         adapter.SelectCommand.CommandType = CommandType.Text
         adapter.SelectCommand.Parameters.AddWithValue("@DatabaseName", strDatabaseName)
-        Dim ds As Object = New DataSet
+        Dim ds As New DataSet
         Try
             adapter.Fill(ds)
         Catch ex As Exception

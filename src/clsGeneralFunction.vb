@@ -13,10 +13,10 @@ Public Class clsGeneralFunction
     Public Const CB_FINDSTRING As Long = &H14C
     Public Const CB_SHOWDROPDOWN As Long = &H14F
 
-    Public Function FormatGridDate(ByVal strdate As Date) As String
+    Public Function FormatGridDate(ByVal dtmDate As Date) As String
         ' Output is day, abbreviated month name and four-digit year, e.g. 05-Mar-2007; the month
         ' name follows the current culture.
-        FormatGridDate = Convert.ToDateTime(strdate).ToString("dd-MMM-yyyy")
+        FormatGridDate = dtmDate.ToString("dd-MMM-yyyy")
     End Function
 
     Public Function ReplaceGridDisplayStr(ByVal str As String) As String
@@ -159,8 +159,8 @@ Public Class clsGeneralFunction
     ''' <summary>
     ''' FormatStr is a .NET custom date pattern; the default matches FormatGridDate.
     ''' </summary>
-    Public Function FormatDate(ByVal strdate As Date, Optional ByVal FormatStr As String = "dd-MMM-yyyy") As String
-        FormatDate = Convert.ToDateTime(strdate).ToString(FormatStr)
+    Public Function FormatDate(ByVal dtmDate As Date, Optional ByVal FormatStr As String = "dd-MMM-yyyy") As String
+        FormatDate = dtmDate.ToString(FormatStr)
     End Function
 
     Public Function FormatNullableDate(ByVal strdate As String) As String

@@ -9,7 +9,7 @@ Public Class frmRestoreDBOption
         Dim dat As SqlDataAdapter
         Dim t As DataTable
         Dim count As Integer
-        Dim ds
+        Dim ds As DataSet
 
         sql_str = "SELECT name FROM sys.databases WHERE name = @name"
 
@@ -46,7 +46,7 @@ Public Class frmRestoreDBOption
         Dim dat As SqlDataAdapter
         Dim t As DataTable
         Dim count As Integer
-        Dim ds
+        Dim ds As DataSet
 
         sql_str = "SELECT name FROM sys.databases WHERE name = @name"
 

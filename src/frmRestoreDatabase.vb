@@ -315,7 +315,7 @@ L0:
             Call ChangeLogicalFileName(strDBName & "_Archive", strDBName & "_log", strDBName & "_Archive_log")
             MsgBox("DATABASE HAS BEEN SUCCESSFULLY RESTORED.")
         Catch ex As Exception
-            MsgBox(ex.Message.ToString, MsgBoxStyle.Information)
+            MsgBox(ex.Message, MsgBoxStyle.Information)
             connC.Close()
         End Try
     End Sub
@@ -468,7 +468,7 @@ L0:
 
 
         Catch ex As Exception
-            MsgBox(ex.Message.ToString, MsgBoxStyle.Information)
+            MsgBox(ex.Message, MsgBoxStyle.Information)
             connC.Close()
         End Try
     End Sub
