@@ -8,10 +8,10 @@ Public Class LoginForm
         Catch ex As Exception
             'error occured
         End Try
-        Dim cnSenderDatabase As SqlConnection
-        cnSenderDatabase = New SqlConnection(strMasterConnectionString)
+        Dim cnMasterDatabase As SqlConnection
+        cnMasterDatabase = New SqlConnection(strMasterConnectionString)
         Dim strSQLQuery As String = "SELECT name FROM sys.databases WHERE name = @DatabaseName"
-        Dim adapter As New SqlDataAdapter(strSQLQuery, cnSenderDatabase)
+        Dim adapter As New SqlDataAdapter(strSQLQuery, cnMasterDatabase)
         adapter.SelectCommand.CommandType = CommandType.Text
         adapter.SelectCommand.Parameters.AddWithValue("@DatabaseName", strDatabaseName)
         Dim ds As New DataSet
@@ -93,12 +93,12 @@ Err_Handler:
                 frmRestoreDatabase.lblRestoreType.Text = "EDB"
                 frmRestoreDatabase.Show()
             Else
-                MsgBox("ONLY ADMIN USER CAN LOGIN.", MsgBoxStyle.Information, "norvovo3.0_RESTORE")
+                MsgBox("ONLY ADMIN USER CAN LOGIN.", MsgBoxStyle.Information, strApplicationName)
                 UsernameTextBox.Focus()
             End If
         Else
             If Not UsernameTextBox.Text = "" And Not PasswordTextBox.Text = "" Then
-                MsgBox("INVALID USER NAME OR PASSWORD.", MsgBoxStyle.Information, "norvovo3.0_RESTORE")
+                MsgBox("INVALID USER NAME OR PASSWORD.", MsgBoxStyle.Information, strApplicationName)
             End If
             UsernameTextBox.Focus()
         End If
