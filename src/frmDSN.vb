@@ -1,5 +1,5 @@
 ''' <summary>
-''' Asks for the four connection values, writes them to Server.ini in the order ConnectDatbase
+''' Asks for the four connection values, writes them to Server.ini in the order ConnectDatabase
 ''' reads them, and tries the master connection.
 ''' </summary>
 Public Class frmDSN
@@ -38,7 +38,7 @@ Public Class frmDSN
         file.WriteLine(txtPassword.Text)
         file.Close()
 
-        If ConnectDatbase(0) = True Then
+        If ConnectDatabase(0) = True Then
             Me.Dispose(False)
             frmRestoreDBOption.Show()
         Else

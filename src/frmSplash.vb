@@ -10,7 +10,7 @@ Public Class frmSplash
         ProgressBar1.Visible = False
         Timer1.Enabled = False
 
-        If ConnectDatbase(1) = True Then
+        If ConnectDatabase(1) = True Then
             Me.Dispose(False)
             LoginForm.Show()
         Else
@@ -48,7 +48,7 @@ Public Class frmSplash
             ' MyProgress stays 100, so an enabled timer would repeat the check each tick.
             Timer1.Enabled = False
 
-            If ConnectDatbase(1) = True Then
+            If ConnectDatabase(1) = True Then
                 Me.Dispose(False)
                 frmRestoreDBOption.Show()
             Else

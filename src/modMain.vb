@@ -40,7 +40,7 @@ Module modMain
     Private IV As Byte() = {&H26, &H37, &HCE, &H30, &H1C, &H40, &H14, &H10}
     Private stringKey As String = "<ENCRYPTION_KEY>"
 
-    Public Function ConnectDatbase(Optional ByVal intDBType As Integer = 1) As Boolean
+    Public Function ConnectDatabase(Optional ByVal intDBType As Integer = 1) As Boolean
         On Error GoTo Err_Handler
         Dim counter As Integer = 0
         ' Read the file line by line.
@@ -72,9 +72,9 @@ Module modMain
 
         cnReccontSetupDatabase.Open()
         If cnReccontSetupDatabase.State = ConnectionState.Open Then
-            ConnectDatbase = True
+            ConnectDatabase = True
         Else
-            ConnectDatbase = False
+            ConnectDatabase = False
         End If
         cnReccontSetupDatabase.Close()
         Exit Function

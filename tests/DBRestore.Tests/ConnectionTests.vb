@@ -92,7 +92,7 @@ Public Class ConnectionTests
     Public Sub RestoreBlank_CreatesDatabaseAndArchive_OnlyWhenNew()
         RunOnUi(Sub()
                     WriteServerIni("BlankShop")
-                    Assert.True(ConnectDatbase(0))
+                    Assert.True(ConnectDatabase(0))
                     Dim options As New frmRestoreDBOption
                     options.Show()
                     options.btnRestoreBlankDatabase.PerformClick()
@@ -112,7 +112,7 @@ Public Class ConnectionTests
     Public Sub RestoreExisting_OpensLogin_OnlyWhenDatabaseExists()
         RunOnUi(Sub()
                     WriteServerIni("ExistingShop")
-                    Assert.True(ConnectDatbase(0))
+                    Assert.True(ConnectDatabase(0))
                     Dim options As New frmRestoreDBOption
                     options.Show()
                     options.btnRestoreExistingDatabase.PerformClick()
@@ -129,7 +129,7 @@ Public Class ConnectionTests
     Public Sub Login_MissingDatabase_OpensRestore()
         RunOnUi(Sub()
                     WriteServerIni("GoneShop")
-                    Assert.True(ConnectDatbase(0))
+                    Assert.True(ConnectDatabase(0))
                     Dim login As New LoginForm
                     login.Show()
                     WaitFor(Of frmRestoreDatabase)()
@@ -140,7 +140,7 @@ Public Class ConnectionTests
     Public Sub Login_ServerRefusesMasterConnection_SaysWhyAndStays()
         RunOnUi(Sub()
                     WriteServerIni("RefusedShop", "wrong")
-                    Assert.False(ConnectDatbase(0))
+                    Assert.False(ConnectDatabase(0))
                     Dim login As New LoginForm
                     login.Show()
                     Assert.Contains("Login failed", Said.Single())
@@ -162,7 +162,7 @@ Public Class ConnectionTests
         RunOnUi(Sub()
                     CreateDatabaseWithUsers("AdminShop", "boss", "b0ss", 1001)
                     WriteServerIni("AdminShop")
-                    Assert.True(ConnectDatbase(1))
+                    Assert.True(ConnectDatabase(1))
                     Dim login As New LoginForm
                     login.Show()
                     login.UsernameTextBox.Text = "boss"
@@ -180,7 +180,7 @@ Public Class ConnectionTests
         RunOnUi(Sub()
                     CreateDatabaseWithUsers("ClerkShop", "boss", "b0ss", 1001, "clerk", "c1erk", 5)
                     WriteServerIni("ClerkShop")
-                    Assert.True(ConnectDatbase(1))
+                    Assert.True(ConnectDatabase(1))
                     Dim login As New LoginForm
                     login.Show()
                     login.cmdLogin.PerformClick()

@@ -5,7 +5,7 @@ Public Class RestoreTests
     ''' <summary>"Restore Blank Database" for a new database, as the program reaches it from frmDSN.</summary>
     Private Shared Function OpenBlankRestore(ByVal database As String) As frmRestoreDatabase
         WriteServerIni(database)
-        Assert.True(ConnectDatbase(0))
+        Assert.True(ConnectDatabase(0))
         Dim options As New frmRestoreDBOption
         options.Show()
         options.btnRestoreBlankDatabase.PerformClick()
@@ -15,7 +15,7 @@ Public Class RestoreTests
     ''' <summary>The restore form in "EDB" mode, as LoginForm opens it for an admin of that database.</summary>
     Private Shared Function OpenAdminRestore(ByVal database As String) As frmRestoreDatabase
         WriteServerIni(database)
-        Assert.True(ConnectDatbase(1))
+        Assert.True(ConnectDatabase(1))
         Dim restore As New frmRestoreDatabase
         restore.lblRestoreType.Text = "EDB"
         restore.Show()
@@ -70,7 +70,7 @@ Public Class RestoreTests
                     Assert.Equal({"BdbShop_Archive", "BdbShop_Archive_log"}, LogicalNames("BdbShop_Archive"))
                     Assert.Equal(1, Sql("BdbShop_Archive", "SELECT * FROM UserMaster").Rows.Count)
 
-                    Assert.True(ConnectDatbase(1))
+                    Assert.True(ConnectDatabase(1))
                     Dim login As New LoginForm
                     login.Show()
                     login.UsernameTextBox.Text = "boss"
