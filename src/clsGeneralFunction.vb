@@ -123,21 +123,21 @@ Public Class clsGeneralFunction
     ''' The year starts in April, so February 2015 gives "14-15" and May 2015 gives "15-16".
     ''' </summary>
     Public Function GetFinancialYear() As String
-        Dim intCurrYear, nIntNextYear As Short
+        Dim intCurrMonth, intCurrYear As Short
         Dim FinancialYear As String
 
         'Taking the system current date month and make it short value
-        intCurrYear = CShort(Month(Now))
+        intCurrMonth = CShort(Month(Now))
 
 
         'Taking the system date year is short year format
-        nIntNextYear = CShort(Right(CStr(Year(Now)), 2))
+        intCurrYear = CShort(Right(CStr(Year(Now)), 2))
 
         ' Months 1 to 3 belong to the year that began the previous April.
-        If intCurrYear < 4 Then
-            FinancialYear = Right(CStr(Year(DateAdd("YYYY", -1, Now))), 2) & "-" & nIntNextYear
+        If intCurrMonth < 4 Then
+            FinancialYear = Right(CStr(Year(DateAdd("YYYY", -1, Now))), 2) & "-" & intCurrYear
         Else
-            FinancialYear = nIntNextYear & "-" & Right(CStr(Year(DateAdd("YYYY", 1, Now))), 2)
+            FinancialYear = intCurrYear & "-" & Right(CStr(Year(DateAdd("YYYY", 1, Now))), 2)
         End If
         GetFinancialYear = FinancialYear
     End Function
@@ -307,8 +307,8 @@ Public Class clsGeneralFunction
     ''' </summary>
     Public Sub SetMouseIcon(ByVal frmActiveform As Form)
 
-        Dim odjItem, ctrItem As Object
-        For Each odjItem In frmActiveform.Controls
+        Dim objItem, ctrItem As Object
+        For Each objItem In frmActiveform.Controls
             For ctrIndex As Integer = 0 To frmActiveform.Controls.Count - 1
                 ctrItem = frmActiveform.Controls(ctrIndex)
                 If TypeOf (ctrItem) Is System.Windows.Forms.GroupBox Or TypeOf (ctrItem) Is System.Windows.Forms.Panel Then
@@ -348,8 +348,8 @@ Public Class clsGeneralFunction
     ''' the same as SetMouseIcon, but tab controls are not touched.
     ''' </summary>
     Public Function LockOperation(ByVal frmActiveform As Form, ByVal blnCmdLock As Boolean) As Integer
-        Dim odjItem, ctrItem As Object
-        For Each odjItem In frmActiveform.Controls
+        Dim objItem, ctrItem As Object
+        For Each objItem In frmActiveform.Controls
             For ctrIndex As Integer = 0 To frmActiveform.Controls.Count - 1
                 ctrItem = frmActiveform.Controls(ctrIndex)
                 If TypeOf (ctrItem) Is System.Windows.Forms.GroupBox Or TypeOf (ctrItem) Is System.Windows.Forms.Panel Then
