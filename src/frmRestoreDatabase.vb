@@ -187,7 +187,7 @@ L0:
     ''' </summary>
     Private Sub BlankdbRestore(ByVal strDBName As String)
         Dim connC As SqlConnection
-        Dim lngSPID As Integer
+        Dim intRow As Integer
         Dim lngTotalRows As Integer
         Dim dtWho As DataTable
         Dim dtvaluetable As DataTable
@@ -212,9 +212,9 @@ L0:
             ' The connection is to master, so it is not itself killed. The dbname match is exact
             ' and case-sensitive.
             If lngTotalRows > 0 Then
-                For lngSPID = 0 To dtWho.Rows.Count - 1
-                    If dtWho.Rows(lngSPID)("dbname").ToString = strDBName Then
-                        strsql = "Exec('Kill " & dtWho.Rows(lngSPID)("spid").ToString & "')"
+                For intRow = 0 To dtWho.Rows.Count - 1
+                    If dtWho.Rows(intRow)("dbname").ToString = strDBName Then
+                        strsql = "Exec('Kill " & dtWho.Rows(intRow)("spid").ToString & "')"
                         ctrmdelete = New SqlCommand(strsql, connC)
                         reader = ctrmdelete.ExecuteReader
                         reader.Close()
@@ -260,18 +260,18 @@ L0:
                 ' Only the first logical name is checked. It must contain the target name, which
                 ' rejects a backup taken from a differently named database.
                 If dtvaluetable.Rows(0)("LogicalName").ToString.Contains(strDBName) Then
-                    For lngSPID = 0 To dtvaluetable.Rows.Count - 1
+                    For intRow = 0 To dtvaluetable.Rows.Count - 1
                         ' A comma goes only before non-"D" rows. This relies on the data-file row
                         ' being listed first.
-                        If UCase(dtvaluetable.Rows(lngSPID)("Type").ToString) = "D" Then
-                            strRestoreActive = strRestoreActive & " MOVE '" & dtvaluetable.Rows(lngSPID)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB & "'"
+                        If UCase(dtvaluetable.Rows(intRow)("Type").ToString) = "D" Then
+                            strRestoreActive = strRestoreActive & " MOVE '" & dtvaluetable.Rows(intRow)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB & "'"
                             ' Substring drops the last four characters of the path, so
                             ' "D:\Data\Shop.mdf" gives "D:\Data\Shop_Archive.mdf" and
                             ' "D:\Data\Shop_Archive.ldf".
-                            strRestoreArchive = strRestoreArchive & " MOVE '" & dtvaluetable.Rows(lngSPID)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB.Substring(0, stractiveDB.Length - 4) & "_Archive.mdf'"
+                            strRestoreArchive = strRestoreArchive & " MOVE '" & dtvaluetable.Rows(intRow)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB.Substring(0, stractiveDB.Length - 4) & "_Archive.mdf'"
                         Else
-                            strRestoreActive = strRestoreActive & ", MOVE '" & dtvaluetable.Rows(lngSPID)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB.Substring(0, stractiveDB.Length - 4) & ".ldf'"
-                            strRestoreArchive = strRestoreArchive & ", MOVE '" & dtvaluetable.Rows(lngSPID)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB.Substring(0, stractiveDB.Length - 4) & "_Archive.ldf'"
+                            strRestoreActive = strRestoreActive & ", MOVE '" & dtvaluetable.Rows(intRow)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB.Substring(0, stractiveDB.Length - 4) & ".ldf'"
+                            strRestoreArchive = strRestoreArchive & ", MOVE '" & dtvaluetable.Rows(intRow)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB.Substring(0, stractiveDB.Length - 4) & "_Archive.ldf'"
                         End If
                     Next
                 Else
@@ -345,7 +345,7 @@ L0:
     Private Sub dbRestore(ByVal strDBName As String)
         Dim connC As SqlConnection
 
-        Dim lngSPID As Integer
+        Dim intRow As Integer
         Dim lngTotalRows As Integer
         Dim dtWho As DataTable
 
@@ -371,9 +371,9 @@ L0:
             dtWho = ds.Tables(0)
             lngTotalRows = dtWho.Rows.Count
             If lngTotalRows > 0 Then
-                For lngSPID = 0 To dtWho.Rows.Count - 1
-                    If dtWho.Rows(lngSPID)("dbname").ToString = strDBName Then
-                        strsql = "Exec('Kill " & dtWho.Rows(lngSPID)("spid").ToString & "')"
+                For intRow = 0 To dtWho.Rows.Count - 1
+                    If dtWho.Rows(intRow)("dbname").ToString = strDBName Then
+                        strsql = "Exec('Kill " & dtWho.Rows(intRow)("spid").ToString & "')"
                         ctrmdelete = New SqlCommand(strsql, connC)
                         reader = ctrmdelete.ExecuteReader
                         reader.Close()
@@ -414,11 +414,11 @@ L0:
                 ' contain the target name.
                 If rdValidation.Checked = True Then
                     If dtvaluetable.Rows(0)("LogicalName").ToString.Contains(strDBName) = False Then
-                        For lngSPID = 0 To dtvaluetable.Rows.Count - 1
-                            If UCase(dtvaluetable.Rows(lngSPID)("Type").ToString) = "D" Then
-                                strRestore = strRestore & " MOVE '" & dtvaluetable.Rows(lngSPID)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB & "'"
+                        For intRow = 0 To dtvaluetable.Rows.Count - 1
+                            If UCase(dtvaluetable.Rows(intRow)("Type").ToString) = "D" Then
+                                strRestore = strRestore & " MOVE '" & dtvaluetable.Rows(intRow)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB & "'"
                             Else
-                                strRestore = strRestore & ", MOVE '" & dtvaluetable.Rows(lngSPID)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB.Substring(0, stractiveDB.Length - 4) & ".ldf'"
+                                strRestore = strRestore & ", MOVE '" & dtvaluetable.Rows(intRow)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB.Substring(0, stractiveDB.Length - 4) & ".ldf'"
                             End If
                         Next
                     Else
@@ -432,11 +432,11 @@ L0:
                     End If
                 Else
                     If dtvaluetable.Rows(0)("LogicalName").ToString.Contains(strDBName) Then
-                        For lngSPID = 0 To dtvaluetable.Rows.Count - 1
-                            If UCase(dtvaluetable.Rows(lngSPID)("Type").ToString) = "D" Then
-                                strRestore = strRestore & " MOVE '" & dtvaluetable.Rows(lngSPID)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB & "'"
+                        For intRow = 0 To dtvaluetable.Rows.Count - 1
+                            If UCase(dtvaluetable.Rows(intRow)("Type").ToString) = "D" Then
+                                strRestore = strRestore & " MOVE '" & dtvaluetable.Rows(intRow)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB & "'"
                             Else
-                                strRestore = strRestore & ", MOVE '" & dtvaluetable.Rows(lngSPID)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB.Substring(0, stractiveDB.Length - 4) & ".ldf'"
+                                strRestore = strRestore & ", MOVE '" & dtvaluetable.Rows(intRow)("LogicalName").ToString.Replace("'", "''") & "' TO '" & stractiveDB.Substring(0, stractiveDB.Length - 4) & ".ldf'"
                             End If
                         Next
                     Else
