@@ -27,7 +27,7 @@ Public Class frmDSN
     End Function
 
     Private Sub cmdConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdConnect.Click
-        '//Save the settings one a line, then connect to master: the database may not exist yet
+        '//Save the settings one to a line, then connect to master: the database may not exist yet
         If ValidateMe() = False Then
             Exit Sub
         End If
